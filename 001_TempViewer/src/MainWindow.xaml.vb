@@ -442,9 +442,10 @@ Public Class MainWindow
     End Sub
 
     Private Sub MinTBox_LostFocus(sender As Object, e As RoutedEventArgs) Handles MinTBox.LostFocus
-        ' TryParse writes straight into MinTemp and sets it to 0 on failure. The box then shows 0,
-        ' while the field and legend stay as last drawn.
-        If Integer.TryParse(MinTBox.Text, MinTemp) Then
+        ' A box that holds no whole number keeps the level in force and shows it again.
+        Dim Level As Integer
+        If Integer.TryParse(MinTBox.Text, Level) Then
+            MinTemp = Level
             DrawTempField(ViewDirection)
             CreateLegend()
         Else
@@ -453,7 +454,9 @@ Public Class MainWindow
     End Sub
 
     Private Sub MaxTBox_LostFocus(sender As Object, e As RoutedEventArgs) Handles MaxTBox.LostFocus
-        If Integer.TryParse(MaxTBox.Text, MaxTemp) Then
+        Dim Level As Integer
+        If Integer.TryParse(MaxTBox.Text, Level) Then
+            MaxTemp = Level
             DrawTempField(ViewDirection)
             CreateLegend()
         Else
