@@ -320,9 +320,6 @@ namespace editor
             sf = StringFormat.GenericDefault;
             sf.Trimming = StringTrimming.None;
             sf.Alignment = StringAlignment.Far;
-
-            // This turns wrapping back on after the base constructor turned it off.
-            WordWrap = true;
         }
 
 
@@ -345,10 +342,25 @@ namespace editor
         }
 
         /// <summary>
-        /// Intentionally empty here, so the gutter setters and WM_PAINT draw nothing extra.
+        /// Draws the gutter over the text: its background, the number of each visible line, then
+        /// the dotted line at its edge.
         /// </summary>
         private void paint()
         {
+            Graphics g = CreateGraphics();
+            g.FillRectangle(gutterBrush, gutterRect);
+            // Lines are found through character indexes, as RTBCode does: under Mono the EM_
+            // messages are not answered.
+            firstVisibleLine = GetLineFromCharIndex(GetCharIndexFromPosition(new Point(0, 0)));
+            for (int line = firstVisibleLine; line < Lines.Length; line++)
+            {
+                int top = GetPositionFromCharIndex(GetFirstCharIndexFromLine(line)).Y;
+                if (top > Height)
+                    break;
+                g.DrawString((line + 1) + ":", gutterFont, gutterTextBrush, new RectangleF(0, top, gutterWidth, gutterFont.Height), sf);
+            }
+            g.DrawLine(dottedLine, gutterWidth, 0, gutterWidth, Height);
+            g.Dispose();
         }
 
 

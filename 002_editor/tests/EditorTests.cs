@@ -46,6 +46,16 @@ namespace editor.Tests
         }
 
         [Fact]
+        public void ALongLineAndTheNextAreEachColouredAsTheirOwn()
+        {
+            string longLine = String.Concat(Enumerable.Repeat("long line ", 30));
+            Type(longLine + "77");
+            Assert.Equal(Color.DarkOrange.ToArgb(), ColorAt(longLine.Length, 2).ToArgb());
+            Type("\nINPUTS");
+            Assert.Equal(Color.Blue.ToArgb(), ColorAt(longLine.Length + 3, 6).ToArgb());
+        }
+
+        [Fact]
         public void PasteInsertsColoursEveryLineAndCountsTheLines()
         {
             Clipboard.SetText("PARAMETERS 1\nCOMMENTS 2\n");
@@ -79,6 +89,27 @@ namespace editor.Tests
             Assert.Equal(Color.Red.ToArgb(), ColorAt(0, 3).ToArgb());
             Assert.Equal(Color.Red.ToArgb(), ColorAt(10, 3).ToArgb());
             Assert.Equal(Color.Black.ToArgb(), ColorAt(6, 1).ToArgb());
+        }
+
+        [Fact]
+        public void TheGutterShowsTheLineNumbers()
+        {
+            for (int line = 1; line <= 12; line++)
+                Type("INPUTS " + line + "\n");
+            editor.Invalidate();
+            Application.DoEvents();
+            // The left end of "10:" to "12:"; the dotted line at the gutter's edge lies further right.
+            Rectangle gutter = editor.RectangleToScreen(new Rectangle(0, 0, 12, editor.ClientSize.Height));
+            using (Bitmap shot = new Bitmap(gutter.Width, gutter.Height))
+            {
+                using (Graphics g = Graphics.FromImage(shot))
+                    g.CopyFromScreen(gutter.Location, Point.Empty, gutter.Size);
+                bool found = false;
+                for (int x = 0; x < shot.Width; x++)
+                    for (int y = 0; y < shot.Height; y++)
+                        found |= shot.GetPixel(x, y).ToArgb() == editor.GutterForegroundColor.ToArgb();
+                Assert.True(found);
+            }
         }
     }
 }
