@@ -76,9 +76,9 @@ Public Class MainWindow
             ReDim XYZData(Dimensions(0), Dimensions(1), Dimensions(2))
             ReDim DXY(Dimensions(0))
             ' Each plane is one skipped line followed by Dimensions(1) rows of Dimensions(0)
-            ' values. Z counts planes from 1, lowest z first. More than Dimensions(2) planes
-            ' throws IndexOutOfRangeException.
-            Do While Not sr.EndOfStream     'Each 'plane' of data read in starting with lowest z
+            ' values. Z counts planes from 1, lowest z first. Reading stops after Dimensions(2)
+            ' planes, so lines after the last plane are not read.
+            Do While Not sr.EndOfStream AndAlso Z < Dimensions(2)     'Each 'plane' of data read in starting with lowest z
                 Z += 1
                 Line = sr.ReadLine          'skip blank line
                 For Y = 1 To Dimensions(1)
@@ -479,8 +479,9 @@ Public Class MainWindow
         ViewSlider.Value += 1
         slide += 1
         ' slide starts at 1 together with the slider, so the timer stops once the last layer is
-        ' shown. With Maximum 5 that is four ticks after the click.
-        If slide = ViewSlider.Maximum Then
+        ' shown. With Maximum 5 that is four ticks after the click. A Maximum of 1, or a view with
+        ' fewer layers picked during the show, stops it at the next tick.
+        If slide >= ViewSlider.Maximum Then
             ViewTimer.Stop()
         End If
     End Sub
@@ -504,14 +505,16 @@ Public Class MainWindow
         CR = 0
         CG = 0
         ' MinTemp and Angle cancel in every swatch formula, so the swatch colours are fixed step
-        ' counts whatever the range. Rect2 gets blue 191 and Rect6 blue 153. Only the labels move
-        ' with the range.
+        ' counts whatever the range. Rect2 to Rect5 take the field's colour at their labels'
+        ' temperatures, counted from the start of their band: Rect2 gets blue 191, Rect3 red 128,
+        ' Rect4 blue 128 and Rect5 green 127. Rect6 gets blue 153. Only the labels move with the
+        ' range.
         CB = (MinTemp + 191 * Angle - MinTemp) / Angle
         Dim MyBrsh2 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect2.Fill = MyBrsh2
 
         ' light blue - purple
-        CR = (MinTemp + 383 * Angle - (MinTemp + 128 * Angle)) / Angle
+        CR = (MinTemp + 383 * Angle - (MinTemp + 255 * Angle)) / Angle
         CG = 0
         CB = 255
         Dim MyBrsh3 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
@@ -520,13 +523,13 @@ Public Class MainWindow
         ' purple - red
         CR = 255
         CG = 0
-        CB = 255 - ((MinTemp + 637 * Angle - (MinTemp + 383 * Angle)) / Angle)
+        CB = 255 - ((MinTemp + 637 * Angle - (MinTemp + 510 * Angle)) / Angle)
         Dim MyBrsh4 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect4.Fill = MyBrsh4
 
         ' red - yellow  
         CR = 255
-        CG = (MinTemp + 892 * Angle - (MinTemp + 637 * Angle)) / Angle
+        CG = (MinTemp + 892 * Angle - (MinTemp + 765 * Angle)) / Angle
         CB = 0
         Dim MyBrsh5 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect5.Fill = MyBrsh5
@@ -546,8 +549,8 @@ Public Class MainWindow
         Rect7.Fill = MyBrsh7
 
         Legend1.Content = Format(MinTemp, "#0.0")
-        ' The labels sit at the same step counts as the swatches. With 0 to 20 degC, 191 steps
-        ' shows 3.3 and 1020 steps shows 17.4.
+        ' The labels of Rect2 to Rect5 sit at the same step counts as their swatches. With 0 to 20
+        ' degC, 191 steps shows 3.3 and 1020 steps shows 17.4.
         Legend2.Content = Format(MinTemp + 191 * Angle, "#0.0")
         Legend3.Content = Format(MinTemp + 383 * Angle, "#0.0")
         Legend4.Content = Format(MinTemp + 637 * Angle, "#0.0")
@@ -569,9 +572,10 @@ Public Class MainWindow
         If result = True Then
             Dim filename As String = dlg.FileName      ' Get name of selected file
             ReadData(filename)                                                'Read data into arrays
-            ViewSlider.Maximum = Dimensions(2)
-            Me.DrawTempField(0)
-            If LayerLabel IsNot Nothing Then LayerLabel.Content = "Z Layer #" & ViewSlider.Value
+            ' The slider and the drawing follow the view that is selected: Z layers for XY, Y layers
+            ' for XZ and X layers for YZ.
+            ViewSlider.Maximum = Dimensions(2 - ViewDirection)
+            ViewSlider_ValueChanged(ViewSlider, Nothing)
         End If
     End Sub
 
