@@ -235,9 +235,9 @@ namespace editor
             maTch = maTch.NextMatch();
             if (maTch.Success)
             {
-                // The path is searched from this token's offset onward. It must contain a
-                // backslash and end in an extension of one to three lowercase letters.
-                string elemFile = @"(\\)+([a-zA-Z_ 0-9()-\[\]]+\\)*([a-zA-Z_ 0-9()-\[\]])+\.[a-z]{1,3}";
+                // The path is searched from this token's offset onward. It may start with a drive,
+                // must contain a backslash and end in an extension of one to three lowercase letters.
+                string elemFile = @"([a-zA-Z]:)?(\\)+([a-zA-Z_ 0-9()-\[\]]+\\)*([a-zA-Z_ 0-9()-\[\]])+\.[a-z]{1,3}";
                 Regex rPath = new Regex(elemFile);
                 Match mTch = rPath.Match(text, maTch.Index);
                 if (mTch.Success)

@@ -137,18 +137,18 @@ namespace editor
 
         protected override void OnTextChanged(EventArgs e)
         {
-            // During a paste this skips base.OnTextChanged as well, so TextChanged subscribers are
-            // not notified for that insert.
+            // During a paste this skips base.OnTextChanged as well; OnPaste raises it once after the
+            // insert. An undo notifies the subscribers but is not recoloured.
             if (antipasti)
             {
                 _isPaint = false;
+                base.OnTextChanged(e);
                 if (_inUndo)
                 {
                     _inUndo = false;
                     return;
                 }
 
-                base.OnTextChanged(e);
                 paint();
             }
         }
@@ -187,9 +187,10 @@ namespace editor
                 case Keys.Control | Keys.V:
                     OnPaste();
                     return true;
-                // Undo is raised here so the flag is already set when its TextChanged arrives.
+                // Undo is raised here so the flag is already set when its TextChanged arrives. With
+                // nothing to undo no TextChanged arrives, so the flag is not set.
                 case Keys.Control | Keys.Z:
-                    _inUndo = true;
+                    _inUndo = CanUndo;
                     Undo();
                     return true;
             }
@@ -258,19 +259,20 @@ namespace editor
             int currLine = GetLineFromCharIndex(SelectionStart);
             Refresh(origLine, currLine);
             antipasti = true;
+            OnTextChanged(EventArgs.Empty);
             // Form must be set before any paste, or this line throws.
             Form.updateNumberLabel();
         }
 
         protected virtual void InsertText(string textToInsert)
         {
-            // Computed before the selection is replaced. For example, a caret at 10 with 5 pasted
-            // characters ends at 15, whatever length the replaced selection had.
-            int savedPosition = (SelectionStart + textToInsert.Length);
+            // The text after the selection is not changed by the insert, so the caret is put back
+            // as far from the end as it was, whatever line breaks the control stores for "\r\n".
+            int charsAfter = TextLength - SelectionStart - SelectionLength;
             this.Select(this.SelectionStart, this.SelectionLength);
             this.SelectedText = textToInsert;
 
-            this.SelectionStart = savedPosition;
+            this.SelectionStart = TextLength - charsAfter;
         }
     }
 
@@ -418,13 +420,13 @@ namespace editor
             set
             {
                 gutterBackgroundColor = value;
-                // A new brush is created; the previous one is not disposed here.
+                gutterBrush.Dispose();
                 gutterBrush = new SolidBrush(value);
                 Invalidate();
             }
         }
 
-        [DefaultValue(typeof(Color), "Goldenrod")]
+        [DefaultValue(typeof(Color), "Green")]
         [Description("Obtient ou défini la couleur d'avant plan du gutter")]
         [Category("Gutter")]
         public Color GutterForegroundColor
@@ -436,12 +438,13 @@ namespace editor
             set
             {
                 gutterForegroundColor = value;
+                gutterTextBrush.Dispose();
                 gutterTextBrush = new SolidBrush(value);
                 Invalidate();
             }
         }
 
-        [DefaultValue(typeof(Color), "ControlDark")]
+        [DefaultValue(typeof(Color), "Green")]
         [Category("Gutter")]
         [Description("Obtient ou défini la couleur de la ligne de séparation")]
         public Color DottedLineColor

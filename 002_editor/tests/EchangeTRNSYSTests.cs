@@ -36,6 +36,13 @@ namespace editor.Tests
         }
 
         [Fact]
+        public void APathWithADriveKeepsItsDrive()
+        {
+            File.WriteAllText(path, Component.Replace("\\bin", "C:\\bin"));
+            Assert.Equal("C:\\bin\\model.exe", new EchangeTRNSYS(path).pathExternalFiles);
+        }
+
+        [Fact]
         public void AFileCutShortIsABadFormat()
         {
             File.WriteAllText(path, Component.Substring(0, Component.IndexOf("EXTERNAL_FILES")));

@@ -72,12 +72,13 @@ namespace editor.Tests
         {
             editor.Text = "INPUTS";
             editor.SelectionStart = 6;
-            Type(" 12");
+            Type("\n12");
             Message msg = new Message();
             object[] args = { msg, Keys.Control | Keys.Z };
             bool taken = (bool)typeof(RTBCode).GetMethod("ProcessCmdKey", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(editor, args);
             Assert.True(taken);
             Assert.Equal("INPUTS", editor.Text);
+            Assert.Equal("1 lines", form.Controls.OfType<Label>().Single().Text);
         }
 
         [Fact]
