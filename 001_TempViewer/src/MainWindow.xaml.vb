@@ -55,7 +55,7 @@ Public Class MainWindow
     Private Sub ReadData(ByVal Filename As String)
         Dim Line As String      'Input line from file
         Dim Z As Integer  'array indexes
-        Dim DXY() As Double       'array of DX or DY value
+        Dim RowTemps() As Double       'one row of temperatures
 
         Using sr As StreamReader = New StreamReader(Filename)
             Z = 0
@@ -74,7 +74,7 @@ Public Class MainWindow
             ' XYZData is filled from index 1 in every dimension, and index 0 is never written. DX,
             ' DY and DZ are filled from index 0, with one spare element at the end.
             ReDim XYZData(Dimensions(0), Dimensions(1), Dimensions(2))
-            ReDim DXY(Dimensions(0))
+            ReDim RowTemps(Dimensions(0))
             ' Each plane is one skipped line followed by Dimensions(1) rows of Dimensions(0)
             ' values. Z counts planes from 1, lowest z first. Reading stops after Dimensions(2)
             ' planes, so lines after the last plane are not read.
@@ -83,10 +83,10 @@ Public Class MainWindow
                 Line = sr.ReadLine          'skip blank line
                 For Y = 1 To Dimensions(1)
                     Line = sr.ReadLine          'Read Data -- y layer by zlayer
-                    ConvertToDbl(Line, DXY)
+                    ConvertToDbl(Line, RowTemps)
                     For X = 1 To Dimensions(0)
-                        ' DXY is zero-based, so column X takes value X-1 of the row.
-                        XYZData(X, Y, Z) = DXY(X - 1)
+                        ' RowTemps is zero-based, so column X takes value X-1 of the row.
+                        XYZData(X, Y, Z) = RowTemps(X - 1)
                     Next
                 Next
             Loop
@@ -162,7 +162,7 @@ Public Class MainWindow
         Dim CG As Integer
         Dim CB As Integer
         Dim Size As Integer
-        Dim TempAngle As Double
+        Dim TempStep As Double
 
         DisplayCanvas.Children.Clear()
         If XYZData Is Nothing OrElse XYZData.Length <= 0 Then Return
@@ -184,7 +184,7 @@ Public Class MainWindow
         ' Each colour step is 1/1173 of the range. Four bands of 255 steps cover 1020 steps, and
         ' 153 more reach MaxTemp. With MinTemp 0 and MaxTemp 20, a cell at 5 degC is 293 steps up,
         ' so it lands in the second band with red 38 and blue 255.
-        TempAngle = (MaxTemp - MinTemp) / 1173.0
+        TempStep = (MaxTemp - MinTemp) / 1173.0
 
         If View = 0 Then
             Z = ViewSlider.Value      'XYlayer number
@@ -208,26 +208,26 @@ Public Class MainWindow
                         CR = 0                                        'darkblue
                         CG = 0
                         CB = 0
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempStep Then
                         CR = 0
                         CG = 0
-                        CB = (XYZData(X, Y, Z) - MinTemp) / TempAngle      'blue - lightblue
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempAngle Then
-                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempAngle)) / TempAngle
+                        CB = (XYZData(X, Y, Z) - MinTemp) / TempStep      'blue - lightblue
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempStep Then
+                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempStep)) / TempStep
                         CG = 0                                            'lightblue - purple
                         CB = 255
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempStep Then
                         CR = 255
                         CG = 0                                            'purple - red            
-                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempAngle)) / TempAngle
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempAngle Then
+                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempStep)) / TempStep
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempStep Then
                         CR = 255
-                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempAngle)) / TempAngle    'red - yellow
+                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempStep)) / TempStep    'red - yellow
                         CB = 0
                     ElseIf XYZData(X, Y, Z) < MaxTemp Then
                         CR = 255
                         CG = 255
-                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempAngle)) / TempAngle   'yellow - white
+                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempStep)) / TempStep   'yellow - white
                     Else
                         CR = 255
                         CG = 255
@@ -269,26 +269,26 @@ Public Class MainWindow
                         CR = 0                                        'darkblue
                         CG = 0
                         CB = 0
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempStep Then
                         CR = 0
                         CG = 0
-                        CB = (XYZData(X, Y, Z) - MinTemp) / TempAngle      'blue - lightblue
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempAngle Then
-                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempAngle)) / TempAngle
+                        CB = (XYZData(X, Y, Z) - MinTemp) / TempStep      'blue - lightblue
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempStep Then
+                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempStep)) / TempStep
                         CG = 0                                            'lightblue - purple
                         CB = 255
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempStep Then
                         CR = 255
                         CG = 0                                            'purple - red
-                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempAngle)) / TempAngle
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempAngle Then
+                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempStep)) / TempStep
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempStep Then
                         CR = 255
-                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempAngle)) / TempAngle    'red - yellow
+                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempStep)) / TempStep    'red - yellow
                         CB = 0
                     ElseIf XYZData(X, Y, Z) < MaxTemp Then
                         CR = 255
                         CG = 255
-                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempAngle)) / TempAngle   'yellow - white
+                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempStep)) / TempStep   'yellow - white
                     Else
                         CR = 255
                         CG = 255
@@ -324,26 +324,26 @@ Public Class MainWindow
                         CR = 0                                        'darkblue
                         CG = 0
                         CB = 0
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 255 * TempStep Then
                         CR = 0
                         CG = 0
-                        CB = (XYZData(X, Y, Z) - MinTemp) / TempAngle      'blue - lightblue
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempAngle Then
-                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempAngle)) / TempAngle
+                        CB = (XYZData(X, Y, Z) - MinTemp) / TempStep      'blue - lightblue
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 510 * TempStep Then
+                        CR = (XYZData(X, Y, Z) - (MinTemp + 255 * TempStep)) / TempStep
                         CG = 0                                            'lightblue - purple
                         CB = 255
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempAngle Then
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 765 * TempStep Then
                         CR = 255
                         CG = 0                                            'purple - red
-                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempAngle)) / TempAngle
-                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempAngle Then
+                        CB = 255 - (XYZData(X, Y, Z) - (MinTemp + 510 * TempStep)) / TempStep
+                    ElseIf XYZData(X, Y, Z) < MinTemp + 1020 * TempStep Then
                         CR = 255
-                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempAngle)) / TempAngle    'red - yellow
+                        CG = (XYZData(X, Y, Z) - (MinTemp + 765 * TempStep)) / TempStep    'red - yellow
                         CB = 0
                     ElseIf XYZData(X, Y, Z) < MaxTemp Then
                         CR = 255
                         CG = 255
-                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempAngle)) / TempAngle   'yellow - white
+                        CB = (XYZData(X, Y, Z) - (MinTemp + 1020 * TempStep)) / TempStep   'yellow - white
                     Else
                         CR = 255
                         CG = 255
@@ -475,7 +475,7 @@ Public Class MainWindow
         ViewTimer.Start()
     End Sub
 
-    Sub Each_Tick(o As Object, sender As EventArgs)
+    Sub Each_Tick(sender As Object, e As EventArgs)
         ViewSlider.Value += 1
         slide += 1
         ' slide starts at 1 together with the slider, so the timer stops once the last layer is
@@ -487,12 +487,12 @@ Public Class MainWindow
     End Sub
 
     Private Sub CreateLegend()
-        Dim Angle As Double
+        Dim TempStep As Double
         Dim CR, CG, CB As Integer
-        Angle = (MaxTemp - MinTemp) / 1173.0
+        TempStep = (MaxTemp - MinTemp) / 1173.0
 
         ' A MaxTemp at or below MinTemp leaves the legend as it was.
-        If Angle <= 0 Then Return
+        If TempStep <= 0 Then Return
 
         ' Dark Blue on legend
         CB = 0
@@ -504,17 +504,17 @@ Public Class MainWindow
         ' Blue - light blue
         CR = 0
         CG = 0
-        ' MinTemp and Angle cancel in every swatch formula, so the swatch colours are fixed step
+        ' MinTemp and TempStep cancel in every swatch formula, so the swatch colours are fixed step
         ' counts whatever the range. Rect2 to Rect5 take the field's colour at their labels'
         ' temperatures, counted from the start of their band: Rect2 gets blue 191, Rect3 red 128,
         ' Rect4 blue 128 and Rect5 green 127. Rect6 gets blue 153. Only the labels move with the
         ' range.
-        CB = (MinTemp + 191 * Angle - MinTemp) / Angle
+        CB = (MinTemp + 191 * TempStep - MinTemp) / TempStep
         Dim MyBrsh2 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect2.Fill = MyBrsh2
 
         ' light blue - purple
-        CR = (MinTemp + 383 * Angle - (MinTemp + 255 * Angle)) / Angle
+        CR = (MinTemp + 383 * TempStep - (MinTemp + 255 * TempStep)) / TempStep
         CG = 0
         CB = 255
         Dim MyBrsh3 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
@@ -523,13 +523,13 @@ Public Class MainWindow
         ' purple - red
         CR = 255
         CG = 0
-        CB = 255 - ((MinTemp + 637 * Angle - (MinTemp + 510 * Angle)) / Angle)
+        CB = 255 - ((MinTemp + 637 * TempStep - (MinTemp + 510 * TempStep)) / TempStep)
         Dim MyBrsh4 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect4.Fill = MyBrsh4
 
         ' red - yellow  
         CR = 255
-        CG = (MinTemp + 892 * Angle - (MinTemp + 765 * Angle)) / Angle
+        CG = (MinTemp + 892 * TempStep - (MinTemp + 765 * TempStep)) / TempStep
         CB = 0
         Dim MyBrsh5 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect5.Fill = MyBrsh5
@@ -537,7 +537,7 @@ Public Class MainWindow
         ' yellow - white
         CR = 255
         CG = 255
-        CB = (MaxTemp - (MinTemp + 1020 * Angle)) / Angle
+        CB = (MaxTemp - (MinTemp + 1020 * TempStep)) / TempStep
         Dim MyBrsh6 As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CR, CG, CB))
         Rect6.Fill = MyBrsh6
 
@@ -551,11 +551,11 @@ Public Class MainWindow
         Legend1.Content = Format(MinTemp, "#0.0")
         ' The labels of Rect2 to Rect5 sit at the same step counts as their swatches. With 0 to 20
         ' degC, 191 steps shows 3.3 and 1020 steps shows 17.4.
-        Legend2.Content = Format(MinTemp + 191 * Angle, "#0.0")
-        Legend3.Content = Format(MinTemp + 383 * Angle, "#0.0")
-        Legend4.Content = Format(MinTemp + 637 * Angle, "#0.0")
-        Legend5.Content = Format(MinTemp + 892 * Angle, "#0.0")
-        Legend6.Content = Format(MinTemp + 1020 * Angle, "#0.0")
+        Legend2.Content = Format(MinTemp + 191 * TempStep, "#0.0")
+        Legend3.Content = Format(MinTemp + 383 * TempStep, "#0.0")
+        Legend4.Content = Format(MinTemp + 637 * TempStep, "#0.0")
+        Legend5.Content = Format(MinTemp + 892 * TempStep, "#0.0")
+        Legend6.Content = Format(MinTemp + 1020 * TempStep, "#0.0")
         Legend7.Content = Format(MaxTemp, "#0.0")
     End Sub
 
