@@ -22,7 +22,7 @@ namespace editor
         public const int WM_NCCALCSIZE = 0x83;
         public const int WM_DESTROY = 0x2;
         public const int WM_ERASEBKGND = 0x14;
-        public const int WM_NC_PAINT = 0x85;
+        public const int WM_NCPAINT = 0x85;
         public const int WM_PRINTCLIENT = 0x318;
         public const int WM_USER = 0x400;
         public const int WM_PASTE = 0x302;
@@ -30,7 +30,7 @@ namespace editor
         /// EM_SETMARGINS flag that selects the left margin.
         /// </summary>
         public const int EC_LEFTMARGIN = 0x1;
-        public const int EC_RIGHMARGIN = 0x2;
+        public const int EC_RIGHTMARGIN = 0x2;
         public const int EM_GETSEL = 0xB0;
         public const int EM_SETMARGINS = 0xD3;
         public const int EM_GETMARGINS = 0xD4;
@@ -64,7 +64,7 @@ namespace editor
         /// While false, OnTextChanged does nothing at all. OnPaste clears it so a multi-line insert
         /// is coloured once afterwards by Refresh.
         /// </summary>
-        protected bool antipasti = true;
+        protected bool notPasting = true;
         private Analizer analyse = new Analizer();
         private Dictionary<String, Color> _elementColor = new Dictionary<string, Color>();
 
@@ -117,12 +117,12 @@ namespace editor
                     // 124.
                     analyse.Analize(ref ligne, 0, ligne.Length);
 
-                    Token sup;
-                    while ((sup = analyse.NextToken()) != null)
+                    Token token;
+                    while ((token = analyse.NextToken()) != null)
                     {
-                        SelectionStart = sup.position + first;
-                        SelectionLength = sup.longueur;
-                        SelectionColor = _elementColor[sup.type];
+                        SelectionStart = token.position + first;
+                        SelectionLength = token.longueur;
+                        SelectionColor = _elementColor[token.type];
                     }
                     // Resets the typing colour so new text does not inherit the last token's
                     // colour.
@@ -139,7 +139,7 @@ namespace editor
         {
             // During a paste this skips base.OnTextChanged as well; OnPaste raises it once after the
             // insert. An undo notifies the subscribers but is not recoloured.
-            if (antipasti)
+            if (notPasting)
             {
                 _isPaint = false;
                 base.OnTextChanged(e);
@@ -245,7 +245,7 @@ namespace editor
 
         public void OnPaste()
         {
-            antipasti = false;
+            notPasting = false;
             // The start line is taken before inserting, and the end line after, because the insert
             // moves the caret past the new text.
             int origLine = GetLineFromCharIndex(SelectionStart);
@@ -258,7 +258,7 @@ namespace editor
 
             int currLine = GetLineFromCharIndex(SelectionStart);
             Refresh(origLine, currLine);
-            antipasti = true;
+            notPasting = true;
             OnTextChanged(EventArgs.Empty);
             // Form must be set before any paste, or this line throws.
             Form.updateNumberLabel();
@@ -376,7 +376,7 @@ namespace editor
 
         protected override void OnTextChanged(EventArgs e)
         {
-            if (antipasti)
+            if (notPasting)
             {
                 base.OnTextChanged(e);
                 // The width is measured only when the line count changes, not on every keystroke.
