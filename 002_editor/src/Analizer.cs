@@ -48,10 +48,9 @@ namespace editor
             _mylist.Clear();
 
             int pos = position;
-            int fin = last;
             string elemType="";
 
-        while (pos < fin)
+        while (pos < last)
         {
 
             if (text[pos] == ' ' || text[pos] == '\n' || text[pos] == '\r' || text[pos] == '\t')
@@ -66,7 +65,7 @@ namespace editor
                 // Matching ignores case, and with Singleline '.' also matches newlines. Each
                 // pattern is compiled afresh on every position.
                 Regex r = new Regex(pair.Value, RegexOptions.IgnoreCase | RegexOptions.Singleline);
-                Match maTch = r.Match(text, pos, fin - pos);
+                Match maTch = r.Match(text, pos, last - pos);
                 if (maTch.Success)
                     if (longueurMatch < maTch.Value.Length)
                     {

@@ -97,17 +97,17 @@ namespace editor
             catch (Exception e)
             {
                 // Only the message survives; the original exception type and stack trace are lost.
-                throw new Exception(e.Message.ToString());
+                throw new Exception(e.Message);
             }
 
             // Removes everything from '!' to the line end. '.' does not match '\n', so each
             // comment stops at its line.
-            string findComment0 = @"(!.*)";
-            text = Regex.Replace(text, findComment0, "");
+            string findComment = @"(!.*)";
+            text = Regex.Replace(text, findComment, "");
 
             // Collapses runs of blank lines. Only "\r\n" endings are affected.
-            string findComment = @"(\r\n)+";
-            text = Regex.Replace(text, findComment, "\r\n");
+            string findBlankLines = @"(\r\n)+";
+            text = Regex.Replace(text, findBlankLines, "\r\n");
            
             // Every token is a maximal run of non-whitespace, so a type name containing spaces
             // would shift all later positions.
@@ -280,10 +280,9 @@ namespace editor
             int cpt = 1;
             foreach (double elem in inputs)
             {
-                double value = (double)elem;
                 // Numbers are formatted with the current culture, so the file reads back only
                 // under a compatible culture.
-                file += value + "     ! Input-" + (cpt++) + "|-|-Inf|+Inf\r\n";
+                file += elem + "     ! Input-" + (cpt++) + "|-|-Inf|+Inf\r\n";
             }
 
             file += "\r\n";
@@ -298,7 +297,7 @@ nbIn + "         ! nin|-|-Inf|+Inf\r\n\r\n" +
   nbCycleDerivatives + "      ! [Number of cycles]\r\n" +
   nbVariablesDerivatives + "      ! [Number of variables]\r\n\r\n" +
                     "EXTERNAL_FILES\r\n" +
-(nbFiles) + "\r\n"
+nbFiles + "\r\n"
 + pathExternalFiles + "   ! Program file\r\n\r\n" +
 "SPECIAL_CARDS\r\n" +
 specialCards + "\r\n\r\n" +
